@@ -573,7 +573,7 @@ Partial Public Class Form1
 
 #Region "DataGridView Input"
 
-    Private Sub DataGridViewInput_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs)
+    Private Sub DataGridViewInput_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles DataGridViewInput.DataError
 
         Dim bytColumn As Integer = e.ColumnIndex
 

@@ -263,7 +263,6 @@ Partial Class Form1
         'clmDTMF
         '
         Me.clmDTMF.HeaderText = "DTMF Code"
-        Me.clmDTMF.MaxInputLength = 12
         Me.clmDTMF.Name = "clmDTMF"
         Me.clmDTMF.Width = 200
         '
