@@ -189,6 +189,8 @@ Partial Public Class Form1
                                 'Break Read Loop Reload or Read Again
                                 intTempData = intTempData + (iCount * 16)
                                 blnRolledOver = False
+                                ' Back at the master pointer, the retried block is again the first.
+                                If intTempData = intMasterPointer Then blnFirstRead = True
                             End If
 
 

@@ -81,6 +81,42 @@ Public Class Bench
         Return listener
     End Function
 
+    ''' <summary>A unit that gives each request (its first six bytes) to the test, which answers it or, with Nothing, does not.</summary>
+    Public Function PlugScriptedUnit(ByVal answer As Func(Of Byte(), Byte())) As TcpListener
+        Dim listener As TcpListener = PlugMuteUnit()
+        Dim server As New Thread(Sub()
+                                     Do
+                                         Try
+                                             Using client As TcpClient = listener.AcceptTcpClient()
+                                                 Dim stream As NetworkStream = client.GetStream()
+                                                 Dim request As New List(Of Byte)
+                                                 Dim value As Integer = stream.ReadByte()
+                                                 Do Until value < 0
+                                                     request.Add(CByte(value))
+                                                     If request.Count >= 8 AndAlso request.Count = 8 + If(request(1) = &H10, request(5), 0) Then
+                                                         Dim reply() As Byte = answer(request.Take(6).ToArray())
+                                                         If reply IsNot Nothing Then stream.Write(reply, 0, reply.Length)
+                                                         request.Clear()
+                                                     End If
+                                                     value = stream.ReadByte()
+                                                 Loop
+                                             End Using
+                                         Catch ex As IOException
+                                             ' The program closed the port.
+                                         Catch ex As Exception
+                                             Exit Do
+                                         End Try
+                                     Loop
+                                 End Sub) With {.IsBackground = True}
+        server.Start()
+        Return listener
+    End Function
+
+    ''' <summary>The unit's answer to a request: 99, the function, 00, the length, the data and a CRC that Form1 does not check.</summary>
+    Public Shared Function Reply(ByVal request() As Byte, ByVal ParamArray data() As Byte) As Byte()
+        Return New Byte() {&H99, request(1), 0, CByte(data.Length)}.Concat(data).Concat(New Byte(1) {}).ToArray()
+    End Function
+
     Public Function Image() As Byte()
         Return File.ReadAllBytes(ImageFile)
     End Function

@@ -53,6 +53,27 @@ Public Class EventLogTests
     End Sub
 
     <Fact>
+    Public Sub ReadLog_AsksForTheFirstBlockAgainWhenItGoesUnanswered()
+        Using bench As New Bench()
+            Dim unanswered As Integer = 4   ' one TransmitSerial's attempts
+            Dim unit = bench.PlugScriptedUnit(Function(request)
+                                                  If request(3) = &HFD Then Return Bench.Reply(request, 0, 2, &H10)
+                                                  If request(2) <> 2 Then Return Bench.Reply(request, Enumerable.Repeat(CByte(&HFF), request(5)).ToArray())
+                                                  unanswered -= 1
+                                                  If unanswered >= 0 Then Return Nothing
+                                                  Return Bench.Reply(request, 1, &H10, &H20, 8, &H15, 6, &H24, 0, 0, 1, 5, 0, 0, 0, 0, 0)
+                                              End Function)
+            bench.Run(Sub(form)
+                          Dim deadline As Date = Now.AddSeconds(15)
+                          bench.Later(Function() form.lstEventLog.Items.Count > 0 OrElse Now > deadline, Sub() form.tsb_ReadLog.PerformClick())
+                          form.tsb_ReadLog.PerformClick()
+                          Assert.Equal({"Power Up"}, form.lstEventLog.Items.Cast(Of ListViewItem).Select(Function(r) r.SubItems(1).Text))
+                      End Sub)
+            unit.Stop()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ReadLog_SaysWhenNotConnectedOrThePointerIsOutsideTheLog()
         Using bench As New Bench()
             bench.Run(Sub(form) form.tsb_ReadLog.PerformClick())
