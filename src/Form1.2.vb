@@ -651,6 +651,7 @@ Partial Public Class Form1
                 If g_blnReceived = True And gstrRxd.Length = RxdNumBytes Then
                     gstrRxd = gstrRxd.Substring(4, gstrRxd.Length - 6)
                 Else
+                    g_blnReceived = False 'a reply of the wrong length is tried again
                     bytAttemp = bytAttemp + 1 'increment attemps
                 End If
 

@@ -314,9 +314,7 @@ Partial Public Class Form1
 
             Return strTxData
         Catch ex As Exception
-            Dim t As String
-            t = strAction = ""
-            Return t
+            Throw
         End Try
     End Function
 
@@ -424,7 +422,7 @@ Partial Public Class Form1
             strTxData = New String(System.Text.Encoding.GetEncoding(gstrEncoding).GetChars(ByteArray, 0, 128))
             Return strTxData
         Catch ex As Exception
-            Return ""
+            Throw
         End Try
     End Function
 
@@ -490,11 +488,12 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
+            g_blnReceived = False
         Finally
             tss_UserPrompt.Text = "Write Complete.."
-            ' The error box depends only on g_blnReceived, so an exception caught above that
-            ' leaves it True still ends with "Write Complete..".
-            If g_blnReceived = False Then
+            ' Complete only when the last block sent was acknowledged with Chr(1); an exception
+            ' above clears g_blnReceived.
+            If g_blnReceived = False Or strRxData <> Chr(1) Then
                 MessageBox.Show("Write Operation Unsuccessful", "Write Error", MessageBoxButtons.OK)
                 tss_UserPrompt.Text = "Write Unsuccessful.."
             End If

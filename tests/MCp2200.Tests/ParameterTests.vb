@@ -108,7 +108,7 @@ Public Class ParameterTests
     End Sub
 
     <Fact>
-    Public Sub ReadAndWrite_SayWhenTheUnitIsNotConnectedOrDoesNotAnswer()
+    Public Sub ReadAndWrite_SayWhenTheUnitIsNotConnected_DoesNotAnswerOrAnswersAmiss()
         Using bench As New Bench()
             bench.Run(Sub(form)
                           form.btnRead.PerformClick()
@@ -116,15 +116,25 @@ Public Class ParameterTests
                       End Sub)
             Assert.Equal({"Read Error: Not connected to USB Device", "Read Error: Not connected to USB Device"}, bench.Boxes)
             bench.Boxes.Clear()
+            Dim readThenWrite As Action(Of MCp2200.Form1) = Sub(form)
+                                                                 form.btnRead.PerformClick()
+                                                                 Assert.Equal(" Read Failed.. ", form.tss_UserPrompt.Text)
+                                                                 form.btnWrite.PerformClick()
+                                                                 Assert.Equal("Write Unsuccessful..", form.tss_UserPrompt.Text)
+                                                             End Sub
             Dim mute = bench.PlugMuteUnit()
-            bench.Run(Sub(form)
-                          form.btnRead.PerformClick()
-                          Assert.Equal(" Read Failed.. ", form.tss_UserPrompt.Text)
-                          form.btnWrite.PerformClick()
-                          Assert.Equal("Write Unsuccessful..", form.tss_UserPrompt.Text)
-                      End Sub)
+            bench.Run(readThenWrite)
             mute.Stop()
             Assert.Equal({"error: error", "Read Error: Read Operation Unsuccessful", "error: error", "Write Error: Write Operation Unsuccessful"}, bench.Boxes)
+            bench.Boxes.Clear()
+            ' The 0x0E1 block comes back one byte too long; writes get 00, not the 01 that acknowledges them.
+            Dim amiss = bench.PlugScriptedUnit(Function(request)
+                                                   If request(1) = &H10 Then Return Bench.Reply(request, 0)
+                                                   Return Bench.Reply(request, New Byte(If(request(3) = &HE1, 45, request(5) - 1)) {})
+                                               End Function)
+            bench.Run(readThenWrite)
+            amiss.Stop()
+            Assert.Equal({"error: error", "Read Error: Read Operation Unsuccessful", "Write Error: Write Operation Unsuccessful"}, bench.Boxes)
         End Using
     End Sub
 
