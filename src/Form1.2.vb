@@ -42,7 +42,7 @@ Partial Public Class Form1
                 End If
             Next
         Catch ex As Exception
-            MessageBox.Show(Math.E.ToString)
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -243,7 +243,7 @@ Partial Public Class Form1
             USBPort.RegisterForDeviceChange(True, Me.Handle)  'register for device event when device connected or disconacted
             CheckUSBDevice() 'check if there is an device connected
         Catch ex As Exception
-
+            MainError()
         End Try
        
     End Sub

@@ -384,7 +384,8 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-
+            MainError()
+            FileClose(1)
         End Try
 
     End Sub
@@ -565,7 +566,7 @@ Partial Public Class Form1
             ' Any failure, such as an index past the end of one of the arrays, reaches the caller
             ' through blnError.
             blnError = True
-            MessageBox.Show(Math.E.ToString)
+            MessageBox.Show(ex.Message)
 
         End Try
 

@@ -146,6 +146,7 @@ Partial Public Class Form1
         Marshal.StructureToPtr(MyDeviceBroadcastDeviceInterface, devBroadcastDeviceInterfaceBuffer, True)
 
         RegisterDeviceNotification(Handle, devBroadcastDeviceInterfaceBuffer, DEVICE_NOTIFY_ALL_INTERFACE_CLASSES)
+        Marshal.FreeHGlobal(devBroadcastDeviceInterfaceBuffer)
     End Sub
 
     ''' <summary>
