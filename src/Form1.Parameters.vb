@@ -1,5 +1,5 @@
 Imports System.IO.Ports
-Imports SimpleIO_M_dotNet4
+Imports SimpleIO
 Imports Microsoft
 Imports System.Text
 
