@@ -232,7 +232,7 @@ Partial Public Class Form1
             Me.Text = "Prirerel TR-80 Programmer" & Space(3) & "- Version " & My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Build
 
             srlPort.Encoding = System.Text.Encoding.GetEncoding(gstrEncoding)
-            InitMCP2200(&H4D8, &HF268)
+            InitMCP2200(MyDeviceVID, MyDevicePID)
 
             RegisterDeviceNotifications()
             InitVariables()
