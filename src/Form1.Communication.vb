@@ -88,7 +88,6 @@ Partial Public Class Form1
 
     Sub EventLogMin()
 
-        Dim intStartWidth As Integer = lstEventLog.Width
         lstEventLog.Columns(0).Width = 67
         lstEventLog.Columns(1).Width = 131
         lstEventLog.Columns(2).Width = 145
@@ -145,7 +144,7 @@ Partial Public Class Form1
         intNumber = 0
         For i = 0 To 7
             DataGridViewOutput.Rows.Add()
-            DirectCast(DataGridViewOutput.Rows(i).Cells(0), DataGridViewTextBoxCell).Value = (i + 1).ToString
+            DataGridViewOutput.Rows(i).Cells(0).Value = (i + 1).ToString
             dgvComboBoxCell = DirectCast(DataGridViewOutput.Rows(i).Cells(1), DataGridViewComboBoxCell)
             dgvComboBoxCell.Items.Add("Low")
             dgvComboBoxCell.Items.Add("High")
@@ -182,7 +181,7 @@ Partial Public Class Form1
             Next
         Next
         DataGridViewOutput.Rows.Add()
-        DirectCast(DataGridViewOutput.Rows(i).Cells(0), DataGridViewTextBoxCell).Value = "Q"
+        DataGridViewOutput.Rows(i).Cells(0).Value = "Q"
         For i = 1 To 6
             DataGridViewOutput.Rows(8).Cells(i).ReadOnly = True
             DataGridViewOutput.Rows(8).Cells(i).Style.BackColor = Color.LightGray
@@ -196,7 +195,7 @@ Partial Public Class Form1
 
         For i = 0 To 7
             DataGridViewInput.Rows.Add()
-            DirectCast(DataGridViewInput.Rows(i).Cells(0), DataGridViewTextBoxCell).Value = (i + 1).ToString
+            DataGridViewInput.Rows(i).Cells(0).Value = (i + 1).ToString
             dgvComboBoxCell = DirectCast(DataGridViewInput.Rows(i).Cells(1), DataGridViewComboBoxCell)
             dgvComboBoxCell.Items.Add("None")
             dgvComboBoxCell.Items.Add("Disable Outputs")
@@ -369,7 +368,6 @@ Partial Public Class Form1
 
         Dim strFileRecord As String
         Dim blnMoreText As Boolean
-        Dim strTxData(1) As String
         Dim i As Integer
         Dim j As Integer
         Dim intNumberOfRecords As Integer
@@ -692,7 +690,7 @@ Partial Public Class Form1
                     If bytValue = 11 Then
                         strPadback = strPadback & "*"
                     Else
-                        strPadback = strPadback & Hex(bytValue).ToString
+                        strPadback = strPadback & Hex(bytValue)
                     End If
                 Next
                 g_strDTMFCodes(g_bytNumberSelected) = strPadback
@@ -741,7 +739,6 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-            dblPulsetime = dblPulsetime
         End Try
     End Sub
 

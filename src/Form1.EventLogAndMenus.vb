@@ -37,10 +37,7 @@ Partial Public Class Form1
         Dim intMasterPointer As Integer
         Dim blnRolledOver As Boolean = False
         Dim blnFirstRead As Boolean = True
-        Static bytReadBuffer() As Byte = New Byte(2) {}
         Dim iCount As Integer
-        Dim strLog As String = ""
-        Dim intCount As Long = 0
         Dim strHex As String
 
         Try
@@ -144,7 +141,6 @@ Partial Public Class Form1
 
                             End If
                         Next
-                        intCount = intCount + iCount
                         ' Lets a second click on the Read Log button run during a read. That click
                         ' turns g_blnLoopControl off, so the While ends at its next test.
                         Application.DoEvents()
@@ -160,9 +156,6 @@ Partial Public Class Form1
                         If iCount > 0 Then
                             bytRxdData(0) = &H99
                             bytRxdData(1) = &H4
-                            bytRxdData(2) = bytRxdData(2)
-                            bytRxdData(3) = bytRxdData(3)
-                            bytRxdData(4) = bytRxdData(4)
                             bytRxdData(5) = iCount * 16
 
                             strCmd = System.Text.Encoding.GetEncoding(gstrEncoding). _
@@ -174,7 +167,6 @@ Partial Public Class Form1
                             ' address, so the next pass asks for the same block again.
                             If g_blnReceived And strRxd.Length = (iCount * 16) Then
 
-                                strLog = strLog & strRxd
                                 strHex = ""
                                 For intIndex = 0 To strRxd.Length - 1
 
@@ -366,7 +358,6 @@ Partial Public Class Form1
     Private Sub mnuSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSave.Click
 
         Dim strFileName As String = ""
-        Dim bytFile(256) As Byte
 
         Try
             dlgSaveFile.Filter = "(*.Iprg|*.Iprg"
@@ -408,8 +399,7 @@ Partial Public Class Form1
 
                 'Populate Fill Only DTMF Code
                 strData(7) = g_strDTMFCodes(bytPointer)
-                CType(DataGridViewOutput.Rows(bytPointer).Cells(7), _
-               DataGridViewTextBoxCell).Value = strData(7)
+                DataGridViewOutput.Rows(bytPointer).Cells(7).Value = strData(7)
 
 
             Else
@@ -423,8 +413,7 @@ Partial Public Class Form1
                     strData(1) = "Low"
                 End If
 
-                CType(DataGridViewOutput.Rows(bytPointer).Cells(1),  _
-                DataGridViewComboBoxCell).Value = strData(1)
+                DataGridViewOutput.Rows(bytPointer).Cells(1).Value = strData(1)
 
 
                 'Output Function
@@ -448,8 +437,7 @@ Partial Public Class Form1
 
                 End If
 
-                CType(DataGridViewOutput.Rows(bytPointer).Cells(2),  _
-               DataGridViewComboBoxCell).Value = strData(2)
+                DataGridViewOutput.Rows(bytPointer).Cells(2).Value = strData(2)
 
 
                 'Pulse Time Gen2 New Data !!!!!
@@ -457,8 +445,7 @@ Partial Public Class Form1
 
                 ' A combo cell value must match one of the column's items, or the grid raises
                 ' DataError.
-                CType(DataGridViewOutput.Rows(bytPointer).Cells(3),  _
-               DataGridViewComboBoxCell).Value = strData(3)
+                DataGridViewOutput.Rows(bytPointer).Cells(3).Value = strData(3)
 
                 'Toggle Pin
                 strData(4) = "none"
@@ -467,14 +454,12 @@ Partial Public Class Form1
                     strData(4) = "TB2-" & g_bytWaitForInput(bytPointer).ToString
                 End If
 
-                CType(DataGridViewOutput.Rows(bytPointer).Cells(4),  _
-                DataGridViewComboBoxCell).Value = strData(4)
+                DataGridViewOutput.Rows(bytPointer).Cells(4).Value = strData(4)
 
                 ' Stored in units of 100; for example, 5 is shown as "500".
                 strData(5) = (g_bytWaitForInputDelay(bytPointer) * 100).ToString
 
-                CType(DataGridViewOutput.Rows(bytPointer).Cells(5),  _
-                DataGridViewComboBoxCell).Value = strData(5)
+                DataGridViewOutput.Rows(bytPointer).Cells(5).Value = strData(5)
 
                 'Error
                 bytGroup = Math.Floor(bytPointer / 2)
@@ -489,13 +474,11 @@ Partial Public Class Form1
 
                 If strData(6) = "0" Then strData(6) = "none"
 
-                CType(DataGridViewOutput.Rows(bytPointer).Cells(6),  _
-              DataGridViewComboBoxCell).Value = strData(6)
+                DataGridViewOutput.Rows(bytPointer).Cells(6).Value = strData(6)
 
                 'DTMF number
                 strData(7) = g_strDTMFCodes(bytPointer)
-                CType(DataGridViewOutput.Rows(bytPointer).Cells(7),  _
-                DataGridViewTextBoxCell).Value = strData(7)
+                DataGridViewOutput.Rows(bytPointer).Cells(7).Value = strData(7)
 
                 '#####################Input#######################
 
@@ -512,8 +495,7 @@ Partial Public Class Form1
                     Case Else
                         strData(1) = "None"
                 End Select
-                CType(DataGridViewInput.Rows(bytPointer).Cells(1),  _
-                    DataGridViewComboBoxCell).Value = strData(1)
+                DataGridViewInput.Rows(bytPointer).Cells(1).Value = strData(1)
 
                 'Get the Active Level for the Input
                 If ((g_bytActiveLevel >> (bytPointer And &H7)) And &H1) Then
@@ -521,8 +503,7 @@ Partial Public Class Form1
                 Else
                     strData(2) = "Low"
                 End If
-                CType(DataGridViewInput.Rows(bytPointer).Cells(2),  _
-                    DataGridViewComboBoxCell).Value = strData(2)
+                DataGridViewInput.Rows(bytPointer).Cells(2).Value = strData(2)
 
                 'Next Check all 8 outputs to see if output is assigned to input
                 'Inputs 3 to 10
@@ -549,15 +530,13 @@ Partial Public Class Form1
                 ' A value of "0" leaves the cell as it was instead of clearing it, so an earlier
                 ' value stays shown. The repeat delay below works the same way.
                 If Not strData(4) = "0" Then
-                    CType(DataGridViewInput.Rows(bytPointer).Cells(11),  _
-                    DataGridViewComboBoxCell).Value = strData(4)
+                    DataGridViewInput.Rows(bytPointer).Cells(11).Value = strData(4)
                 End If
 
                 strData(5) = g_bytRepeateMessageDelay(bytPointer).ToString
 
                 If Not strData(5) = "0" Then
-                    CType(DataGridViewInput.Rows(bytPointer).Cells(12),  _
-                    DataGridViewComboBoxCell).Value = strData(5)
+                    DataGridViewInput.Rows(bytPointer).Cells(12).Value = strData(5)
                 End If
 
             End If
@@ -577,8 +556,6 @@ Partial Public Class Form1
 #Region "DataGridView Input"
 
     Private Sub DataGridViewInput_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles DataGridViewInput.DataError
-
-        Dim bytColumn As Integer = e.ColumnIndex
 
         'Give Blank Value to cell
         DataGridViewInput.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = ""

@@ -74,7 +74,6 @@ Partial Public Class Form1
         Catch ex As Exception
             ' An input shorter than 47 characters makes Substring throw. Fields parsed before the
             ' throw keep their new values and the rest keep their old ones.
-            strWork = strWork
         End Try
     End Sub
 
@@ -158,7 +157,6 @@ Partial Public Class Form1
                         g_bytNumberSelected += 1
                     Loop Until g_bytNumberSelected > 8
                 Catch ex As Exception
-                    blnDone = blnDone
                 End Try
             End If
         Catch ex As Exception
@@ -187,7 +185,6 @@ Partial Public Class Form1
         Dim intActionRepeate As Integer = 0
         Dim bytActionInputTimeDelay As Byte = 0
         Dim ByteArray(134) As Byte
-        Dim strAction As String = ""
         Dim strInput As String = ""
         Dim i, j As Integer
         Dim ActionAll As Integer
@@ -546,7 +543,7 @@ Partial Public Class Form1
                         currentstring = currentstring + strRxData.Substring(i + 6, 2) + ":"  'hours
                         currentstring = currentstring + strRxData.Substring(i + 4, 2) + ":" 'minutes
                         currentstring = currentstring + strRxData.Substring(i + 2, 2)  'seconds
-                        strEventString(0) = Hex(bytEventTemp).PadLeft(2, "0"c).ToString
+                        strEventString(0) = Hex(bytEventTemp).PadLeft(2, "0"c)
                         strEventString(4) = strRxData.Substring(i + 14, 2) + " / " + strRxData.Substring(i + 16, 2)
                         strEventString(2) = currentstring 'save the time stamp
                         blnEnterString = True

@@ -257,7 +257,7 @@ Partial Public Class Form1
             ' A threshold of 1 makes SerialPort raise DataReceived for every single byte that
             ' arrives.
             srlPort.ReceivedBytesThreshold = 1
-            RxdNumBytes = CStr(7)
+            RxdNumBytes = 7
 
             ' Only a reply equal to Chr(1) counts as success. Any other reply, or any exception
             ' above, returns False.
