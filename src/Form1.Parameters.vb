@@ -182,8 +182,8 @@ Partial Public Class Form1
 
     Public Function AssembleTransmitString2() As String
         Dim strTxData As String
-        Dim intActionRepeate As Integer = 0
-        Dim bytActionInputTimeDelay As Byte = 0
+        Dim intWaitForInputDelay As Integer = 0
+        Dim bytPacked As Byte = 0
         Dim ByteArray(134) As Byte
         Dim strInput As String = ""
         Dim i, j As Integer
@@ -223,24 +223,24 @@ Partial Public Class Form1
             Next i
 
             'get the active level of the input
-            bytActionInputTimeDelay = 0
+            bytPacked = 0
             For i = 0 To 7
                 If DataGridViewInput.Rows(i).Cells(2).Value = "High" Then
-                    bytActionInputTimeDelay = bytActionInputTimeDelay Or (1 << i)
+                    bytPacked = bytPacked Or (1 << i)
                 End If
             Next i
-            ByteArray(bytCount) = bytActionInputTimeDelay
+            ByteArray(bytCount) = bytPacked
             bytCount += 1
 
             For i = 0 To 7
-                bytActionInputTimeDelay = 0
+                bytPacked = 0
                 For j = 0 To 7
                     ' Byte i holds the eight check boxes of input i, with box j in bit j.
                     If DataGridViewInput.Rows(i).Cells(3 + j).Value = True Then
-                        bytActionInputTimeDelay = bytActionInputTimeDelay Or (1 << j)
+                        bytPacked = bytPacked Or (1 << j)
                     End If
                 Next
-                ByteArray(bytCount) = bytActionInputTimeDelay
+                ByteArray(bytCount) = bytPacked
                 bytCount += 1
 
             Next
@@ -261,12 +261,12 @@ Partial Public Class Form1
 
             'now get the wait for return error delays
             For i = 0 To 7 Step 2
-                bytActionInputTimeDelay = WaitForInput(i)
+                bytPacked = WaitForInput(i)
                 ' The even output goes in the high nibble and the odd output in the low nibble,
                 ' the same packing that ReadReceiveString1 undoes.
-                ByteArray(bytCount) = bytActionInputTimeDelay * 16
-                bytActionInputTimeDelay = WaitForInput(i + 1)
-                ByteArray(bytCount) += bytActionInputTimeDelay
+                ByteArray(bytCount) = bytPacked * 16
+                bytPacked = WaitForInput(i + 1)
+                ByteArray(bytCount) += bytPacked
                 bytCount += 1
             Next i
 
@@ -275,34 +275,34 @@ Partial Public Class Form1
                 strInput = DataGridViewOutput.Rows(i).Cells(5).Value
                 ByteArray(bytCount) = 0
                 If strInput <> "" Then
-                    intActionRepeate = strInput
+                    intWaitForInputDelay = strInput
                     ' Stored in units of 100, so 2500 becomes 25. Values above 25500 do not fit a
                     ' byte.
-                    ByteArray(bytCount) = intActionRepeate / 100
+                    ByteArray(bytCount) = intWaitForInputDelay / 100
                 End If
                 bytCount += 1
             Next i
 
             For i = 0 To 7 Step 2
                 strInput = DataGridViewOutput.Rows(i).Cells(6).Value
-                bytActionInputTimeDelay = 0
+                bytPacked = 0
                 If strInput = "none" Then
                     strInput = "0"
                 End If
                 If strInput <> "" Then
                     ' Both values of a pair must be 0 to 15 so that the high value times 16, plus
                     ' the low value, fits one byte. For example, 3 and 5 give 0x35.
-                    bytActionInputTimeDelay = strInput
-                    bytActionInputTimeDelay = bytActionInputTimeDelay * 16
+                    bytPacked = strInput
+                    bytPacked = bytPacked * 16
                 End If
                 strInput = DataGridViewOutput.Rows(i + 1).Cells(6).Value
                 If strInput = "none" Then
                     strInput = "0"
                 End If
                 If strInput <> "" Then
-                    bytActionInputTimeDelay += CByte(strInput)
+                    bytPacked += CByte(strInput)
                 End If
-                ByteArray(bytCount) = bytActionInputTimeDelay
+                ByteArray(bytCount) = bytPacked
                 bytCount += 1
             Next i
             ' The layout is 2 + 8 + 1 + 8 + 8 + 4 + 8 + 4 = 43 bytes, at the same offsets that
@@ -318,15 +318,15 @@ Partial Public Class Form1
     Public Function AssembleTransmitString() As String
 
         Dim strTxData As String
-        Dim intActionRepeate As Integer = 0
+        Dim intInterDigit As Integer = 0
         Dim ByteArray(134) As Byte
-        Dim bytCheckBoxUp As Byte
-        Dim bytCheckBoxDown As Byte
+        Dim bytInitState As Byte
+        Dim bytOutputFunction As Byte
 
         Dim strAction As String = ""
         Dim i, j, k As Integer
         Dim bytCount As Byte = 0
-        Dim baudrate As String
+        Dim strTime As String
 
         Try
             'read data from the output datagridview 
@@ -370,22 +370,22 @@ Partial Public Class Form1
             'get time outs
             For i = 0 To 7
                 j = 0
-                baudrate = DataGridViewOutput.Rows(i).Cells(3).Value
-                If baudrate <> "" Then
-                    j = baudrate / 10
+                strTime = DataGridViewOutput.Rows(i).Cells(3).Value
+                If strTime <> "" Then
+                    j = strTime / 10
                 End If
                 ByteArray(bytCount) = (j And 65280) >> 8
                 ByteArray(bytCount + 1) = (j And 255)
                 bytCount += 2
             Next i
 
-            bytCheckBoxUp = 0
-            bytCheckBoxDown = 0
+            bytInitState = 0
+            bytOutputFunction = 0
             For i = 0 To 7
                 strAction = DataGridViewOutput.Rows(i).Cells(1).Value
 
                 If strAction = "High" Then
-                    bytCheckBoxUp = bytCheckBoxUp Or (1 << i)
+                    bytInitState = bytInitState Or (1 << i)
                 End If
             Next i
 
@@ -395,26 +395,26 @@ Partial Public Class Form1
                 If strAction = "Toggle" Then
                     ' Toggle and Pulse set the same bit, so the mask only separates those two from
                     ' any other mode. Each bit is added at most once, so += acts like Or.
-                    bytCheckBoxDown += (1 << i)
+                    bytOutputFunction += (1 << i)
                 End If
                 If strAction = "Pulse" Then
-                    bytCheckBoxDown += (1 << i)
+                    bytOutputFunction += (1 << i)
                 End If
             Next i
 
             ' Bytes 124 and 125 are the level mask and the Toggle/Pulse mask. Bytes 126 and 127
             ' hold the inter-digit value, which completes the 128 bytes announced in the write
             ' header.
-            ByteArray(bytCount) = bytCheckBoxUp
-            ByteArray(bytCount + 1) = bytCheckBoxDown
-            intActionRepeate = 200
-            baudrate = cmbInterDigit.Text    'inter digit time
-            If baudrate <> "" Then
+            ByteArray(bytCount) = bytInitState
+            ByteArray(bytCount + 1) = bytOutputFunction
+            intInterDigit = 200
+            strTime = cmbInterDigit.Text    'inter digit time
+            If strTime <> "" Then
                 ' The text "1" gives 200, the same as the default, and "0.25" gives 50.
-                intActionRepeate = baudrate / 0.005
+                intInterDigit = strTime / 0.005
             End If
-            ByteArray(bytCount + 2) = (intActionRepeate And 65280) >> 8
-            ByteArray(bytCount + 3) = (intActionRepeate And 255)
+            ByteArray(bytCount + 2) = (intInterDigit And 65280) >> 8
+            ByteArray(bytCount + 3) = (intInterDigit And 255)
 
             strTxData = New String(System.Text.Encoding.GetEncoding(gstrEncoding).GetChars(ByteArray, 0, 128))
             Return strTxData
@@ -428,7 +428,7 @@ Partial Public Class Form1
         Dim strRxData As String = ""
 
         Dim ByteArray(134) As Byte
-        Dim baudrate As String
+        Dim strThirdBlock As String
 
         If MyUSBDeviceConnected = False Then
             MessageBox.Show("Not connected to USB Device", "Read Error", MessageBoxButtons.OK)
@@ -464,7 +464,7 @@ Partial Public Class Form1
                 ' Bytes 31 to 42 (eight startup delays and four packed pairs) are held back for
                 ' the third write. The first 31 bytes run up to the end of the wait-for-input
                 ' nibbles.
-                baudrate = strTxData.Substring(31, 12)
+                strThirdBlock = strTxData.Substring(31, 12)
                 strTxData = New String(System.Text.Encoding.GetEncoding(gstrEncoding).GetChars(ByteArray, 0, 6)) + strTxData.Substring(0, 31)
                 RxdNumBytes = 7
                 strRxData = TransmitSerial(strTxData)
@@ -478,7 +478,7 @@ Partial Public Class Form1
                     ByteArray(3) = &H0
                     ByteArray(4) = &H0
                     ByteArray(5) = 12
-                    strTxData = New String(System.Text.Encoding.GetEncoding(gstrEncoding).GetChars(ByteArray, 0, 6)) + baudrate
+                    strTxData = New String(System.Text.Encoding.GetEncoding(gstrEncoding).GetChars(ByteArray, 0, 6)) + strThirdBlock
                     RxdNumBytes = 7
                     strRxData = TransmitSerial(strTxData)
                 End If
