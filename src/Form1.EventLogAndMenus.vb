@@ -33,7 +33,7 @@ Partial Public Class Form1
         Dim bytRxdData() As Byte = New Byte(7) {}
         Dim strCmd As String
         Dim strRxd As String
-        Dim intTempData As Integer
+        Dim intReadAddress As Integer
         Dim intMasterPointer As Integer
         Dim blnRolledOver As Boolean = False
         Dim blnFirstRead As Boolean = True
@@ -67,10 +67,10 @@ Partial Public Class Form1
                 bytRxdData(2) = Asc(strRxd.Substring(2, 1))
                 ' The 3-character reply is a big-endian address; for example 0x01, 0x23, 0x45
                 ' gives 0x012345.
-                intTempData = (bytRxdData(0) * &H10000) + (bytRxdData(1) * &H100) + bytRxdData(2)
-                intMasterPointer = intTempData
+                intReadAddress = (bytRxdData(0) * &H10000) + (bytRxdData(1) * &H100) + bytRxdData(2)
+                intMasterPointer = intReadAddress
                 ' Assume address should be 00200-1FFFF
-                If intTempData < &H200 Or intTempData > &H1FFFF Then
+                If intReadAddress < &H200 Or intReadAddress > &H1FFFF Then
 
                     'Pointer is outside of limits
                     MessageBox.Show("There is a problem with the read Event Log Pointer",
@@ -83,8 +83,8 @@ Partial Public Class Form1
 
                     While g_blnLoopControl
                         'Check to see if Read Address is within &H0-&H200 if so then make go to &H20000
-                        If blnRolledOver And intTempData >= &H0 And intTempData <= &H200 Then
-                            intTempData = &H20000
+                        If blnRolledOver And intReadAddress >= &H0 And intReadAddress <= &H200 Then
+                            intReadAddress = &H20000
                             blnRolledOver = False
                         End If
 
@@ -97,7 +97,7 @@ Partial Public Class Form1
                             If Not blnFirstRead And Not blnRolledOver Then
 
                                 'It is same address Stop Reading
-                                If intMasterPointer = intTempData Then
+                                If intMasterPointer = intReadAddress Then
 
                                     ' Once the address is back at the master pointer, every later
                                     ' pass exits here with iCount 0. No more requests are sent,
@@ -115,12 +115,12 @@ Partial Public Class Form1
                                 ' Stepping stops on reaching 0x200 or 0x10000, so one request
                                 ' never spans either address. The record at that address is the
                                 ' last one in the batch.
-                                If intTempData >= &H0 And intTempData <= &H200 Then
+                                If intReadAddress >= &H0 And intReadAddress <= &H200 Then
                                     'Reading Outside the Event Address Block
                                     blnRolledOver = True
                                     Exit For
 
-                                ElseIf intTempData = &H10000 Then
+                                ElseIf intReadAddress = &H10000 Then
 
                                     ' On the next pass this skips the master-pointer test once and
                                     ' steps straight to 0x0FFF0.
@@ -130,13 +130,13 @@ Partial Public Class Form1
 
                                 Else
 
-                                    intTempData = intTempData - 16
+                                    intReadAddress = intReadAddress - 16
 
                                 End If
 
                             Else
 
-                                intTempData = intTempData - 16
+                                intReadAddress = intReadAddress - 16
                                 blnRolledOver = False
 
                             End If
@@ -147,11 +147,11 @@ Partial Public Class Form1
                         ' Example: 0x1FFF0 gives byte 4 = 0x01, byte 2 = 0xFF and byte 3 = 0xF0.
                         ' The high byte goes last here, unlike the pointer reply, which sends it
                         ' first.
-                        bytRxdData(4) = (intTempData And &HFF0000) >> 16
-                        bytRxdData(2) = (intTempData And &HFF00) >> 8
-                        bytRxdData(3) = (intTempData And &HFF)
+                        bytRxdData(4) = (intReadAddress And &HFF0000) >> 16
+                        bytRxdData(2) = (intReadAddress And &HFF00) >> 8
+                        bytRxdData(3) = (intReadAddress And &HFF)
 
-                        tss_UserPrompt.Text = "Reading Address 0x" & Hex(intTempData)
+                        tss_UserPrompt.Text = "Reading Address 0x" & Hex(intReadAddress)
 
                         If iCount > 0 Then
                             bytRxdData(0) = &H99
@@ -179,10 +179,10 @@ Partial Public Class Form1
 
                                 'Fail to read all Event Logs
                                 'Break Read Loop Reload or Read Again
-                                intTempData = intTempData + (iCount * 16)
+                                intReadAddress = intReadAddress + (iCount * 16)
                                 blnRolledOver = False
                                 ' Back at the master pointer, the retried block is again the first.
-                                If intTempData = intMasterPointer Then blnFirstRead = True
+                                If intReadAddress = intMasterPointer Then blnFirstRead = True
                             End If
 
 
