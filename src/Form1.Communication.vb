@@ -118,20 +118,20 @@ Partial Public Class Form1
         Loop
     End Sub
 
-    Private Sub DataGridView1_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs) Handles DataGridViewOutput.EditingControlShowing
+    Private Sub DataGridViewOutput_DTMFEditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs) Handles DataGridViewOutput.EditingControlShowing
         If CType(sender, DataGridView).CurrentCellAddress.X = 7 Then     'check which cell is selecte and set it as an DataGridViewTextBoxEditingControl
             txtNumeric = CType(DataGridViewOutput.EditingControl, DataGridViewTextBoxEditingControl)
         End If
     End Sub
 
     Private Sub txtNumeric_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles txtNumeric.KeyPress
-        Dim intAllowedCharacters As Integer = Asc(e.KeyChar)
+        Dim intKeyCode As Integer = Asc(e.KeyChar)
         Dim booleanAllowAnotherChar As Boolean = False
         If txtNumeric.TextLength < 12 Then              'only accept numbers and an asterisk
-            If intAllowedCharacters >= 48 And intAllowedCharacters <= 57 Then booleanAllowAnotherChar = True
-            If intAllowedCharacters = 42 Then booleanAllowAnotherChar = True
+            If intKeyCode >= 48 And intKeyCode <= 57 Then booleanAllowAnotherChar = True
+            If intKeyCode = 42 Then booleanAllowAnotherChar = True
         End If
-        If intAllowedCharacters = 8 Then booleanAllowAnotherChar = True
+        If intKeyCode = 8 Then booleanAllowAnotherChar = True
         If booleanAllowAnotherChar = False Then e.Handled = True     'ignores if not a number or an asterisk or the backspace
     End Sub
 
@@ -574,12 +574,12 @@ Partial Public Class Form1
         Dim i As Byte
         Dim j As Byte
         Dim k As Byte
-        Dim lngTranChar As Byte
+        Dim bytLastIndex As Byte
         Dim bytPoly(2) As Byte
         Dim bytCRC(2) As Byte
         Dim blnCarry As Boolean
 
-        lngTranChar = strHexData.Length - 1
+        bytLastIndex = strHexData.Length - 1
         'Init  start value
         '------------------
         For i = 1 To 2
@@ -587,7 +587,7 @@ Partial Public Class Form1
         Next
         bytPoly(1) = &HA0
         bytPoly(2) = &H1
-        For i = 0 To lngTranChar
+        For i = 0 To bytLastIndex
             k = Asc(strHexData.Substring(i, 1))
             bytCRC(2) = k Xor bytCRC(2)
             For j = 1 To 8

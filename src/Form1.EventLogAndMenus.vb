@@ -262,7 +262,7 @@ Partial Public Class Form1
                 strFileName = dlgSaveFile.FileName
 
                 Dim fs As New FileStream(strFileName, FileMode.Create)
-                Dim t As New StreamWriter(fs)
+                Dim sw As New StreamWriter(fs)
 
                 Try
 
@@ -272,7 +272,7 @@ Partial Public Class Form1
                     strTempString(3) = "Additional Information"
                     strTempString(4) = "Inputs/Outputs"
                     strTempString(5) = "EventString"
-                    t.WriteLine(String.Join(vbTab, strTempString))
+                    sw.WriteLine(String.Join(vbTab, strTempString))
 
                     ' Each row needs at least 6 subitems. A shorter row throws, and the inner
                     ' Catch swallows the error, leaving a partial file that is still flushed and
@@ -286,15 +286,15 @@ Partial Public Class Form1
                         strTempString(4) = lstEventLog.Items(intCount).SubItems(4).Text
                         strTempString(5) = lstEventLog.Items(intCount).SubItems(5).Text
 
-                        t.WriteLine(String.Join(vbTab, strTempString))
+                        sw.WriteLine(String.Join(vbTab, strTempString))
 
                     Next
 
 
                 Catch ex As Exception
                 Finally
-                    t.Flush()
-                    t.Close()
+                    sw.Flush()
+                    sw.Close()
                     fs.Close()
 
                 End Try

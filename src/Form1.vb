@@ -199,7 +199,7 @@ Partial Public Class Form1
         Dim strCommand As String = ""
         ' Now is read only once, so every field comes from the same instant even if the clock
         ' ticks over mid-build.
-        Dim m_dtmCurrentDate As DateTime = Now
+        Dim dtmCurrentDate As DateTime = Now
         Dim strTx As String = ""
         Dim i As Integer = 0
         Dim n As Integer
@@ -211,7 +211,7 @@ Partial Public Class Form1
             ' The fixed layout puts seconds at 0, minutes at 3, hours at 6, day at 9, month at 12
             ' and the year's last two digits at 17. Every Substring offset below depends on this
             ' exact format string.
-            strCommand = m_dtmCurrentDate.ToString("ss:mm:HH dd-MM-yyyy")
+            strCommand = dtmCurrentDate.ToString("ss:mm:HH dd-MM-yyyy")
 
             For i = 0 To 2
                 ' Each two-digit decimal field is read as if it were hex, which packs it as BCD:
