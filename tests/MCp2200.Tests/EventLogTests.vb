@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Jobs 6 and 7: reading the unit's event log and saving it as text.</summary>
+''' <summary>Reading the unit's event log and saving it as text.</summary>
 Public Class EventLogTests
 
     ''' <summary>Eight 16-byte records from 0x200 of the data memory, the pointer after them.</summary>

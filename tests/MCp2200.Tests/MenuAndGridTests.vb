@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Jobs 5, 9, 10 and 11: grid editing, firmware upgrade, Save and the support site.</summary>
+''' <summary>Grid editing, firmware upgrade, Save and the support site.</summary>
 Public Class MenuAndGridTests
 
     <Fact>

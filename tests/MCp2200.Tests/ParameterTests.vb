@@ -1,4 +1,4 @@
-''' <summary>Jobs 3, 4 and 8: reading and writing the unit's settings and setting its clock.</summary>
+''' <summary>Reading and writing the unit's settings and setting its clock.</summary>
 Public Class ParameterTests
 
     ''' <summary>A unit holding settings in every field that the grids show.</summary>

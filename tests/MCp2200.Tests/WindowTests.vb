@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Jobs 1, 2 and 12: the main window, the unit's plugging and the window's size.</summary>
+''' <summary>The main window, the unit's plugging and the window's size.</summary>
 Public Class WindowTests
 
     <Fact>
